@@ -16,7 +16,7 @@ namespace HIconToIcon
 			public Int16 bmBitsPixel;
 			private IntPtr bmBits;
 		}
-		private class BITMAPINFOHEADER{
+		[StructLayout(LayoutKind.Sequential)] private class BITMAPINFOHEADER{
 			public uint biSize;
 			public Int32 biWidth;
 			public Int32 biHeight ;

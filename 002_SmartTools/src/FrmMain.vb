@@ -666,17 +666,17 @@ Namespace SmartTools
         End Sub
 
         ''' <summary>
-        ''' The reset runs only when the confirmation returns OK; any other answer does nothing.
+        ''' The reset runs only when the confirmation returns Yes; any other answer does nothing.
         ''' </summary>
         Private Sub SoftResetSystem()
             Dim Msg As String
             Dim D As SmartTools.Messaging.DlgAdv
             Dim dwControlCode, lpBytesReturned As Integer
             Msg = "This will perform a soft reset. Make sure to save your work before."
-            D = New SmartTools.Messaging.DlgAdv(Messaging.DlgAdv.MessageType.Info, Msg, _
-            Messaging.DlgAdv.ButtonsType.YesNo, New Drawing.Rectangle(36, 50, 168, 136))
+            D = New SmartTools.Messaging.DlgAdv(Messaging.DlgAdv.MessageType.Inform, Msg, _
+            Messaging.DlgAdv.ButtonsType.Yes_NO, New Drawing.Rectangle(36, 50, 168, 136))
             D.ShowDialog()
-            If D.wDlgResult = Messaging.DlgAdv.DlgResult.OK Then
+            If D.wDlgResult = Messaging.DlgAdv.DlgResult.Yes Then
                 dwControlCode = &H101003C
                 lpBytesReturned = 0
                 KernelIoControl(dwControlCode, IntPtr.Zero, 0, IntPtr.Zero, 0, lpBytesReturned)

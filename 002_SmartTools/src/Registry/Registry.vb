@@ -75,7 +75,7 @@ Module RegistryModule
             Case REG_SZ
                 sData = New String(" ", lDataLen + 10)
                 lRetVal = RegQueryValueExString(lhKey, szValueName, 0, lType, sData, lDataLen)
-                If lRetVal = 0 Then vValue = sData Else vValue = ""
+                If lRetVal = 0 Then vValue = sData.Split(Chr(0))(0) Else vValue = ""
             Case REG_DWORD
                 lRetVal = RegQueryValueExInt32(lhKey, szValueName, 0, lType, lData, lDataLen)
                 If lRetVal = 0 Then vValue = CStr(lData) Else vValue = ""
