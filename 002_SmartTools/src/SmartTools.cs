@@ -619,7 +619,7 @@ namespace SmartTools
 
             p_BaseURL += (p_BaseURL.EndsWith("/") ? "" : "/");
             _BaseURL = new Uri(p_BaseURL);
-            _BasePath = Welmeren.Tools.toPath(p_BasePath.Substring(0, p_BasePath.LastIndexOf("\\")));
+            _BasePath = Welmeren.Tools.toPath(p_BasePath.Substring(0, p_BasePath.LastIndexOfAny(new char[] { '\\', '/' })));
             _VersionURL = new Uri(p_BaseURL + p_VersionFile);
             UpdaterFilename = p_UpdaterFile;
             _MainFile = p_MainFile;
