@@ -9,6 +9,6 @@ export MONO_IOMAP=all
 status=0
 xvfb-run -a -s "-screen 0 1024x768x24 +bs" mono "$runner" tests/*/bin/Debug/net48/*.Tests.dll -noshadow -parallel none \
   | tee /tmp/smarttools-tests.log || status=$?
-awk '/Total: [0-9]+/ { gsub(",", ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Failed:" || $i == "Errors:") f += $(i+1) } }
+awk '/Total: *[0-9]+/ { gsub(",", ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Failed:" || $i == "Errors:") f += $(i+1) } }
      END { print t - f " passed, " f " failed" }' /tmp/smarttools-tests.log
 exit $status
