@@ -25,7 +25,7 @@ Namespace SmartTools
         ''' The native call fills this object in place; field order must match the native layout of
         ''' process handle, thread handle, process id and thread id.
         ''' </summary>
-        Public Class ProcessInfo
+        <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)> Public Class ProcessInfo
             Public hProcess As IntPtr
             Public hThread As IntPtr
             Public ProcessId As Integer

@@ -73,7 +73,7 @@ Public Module Harness
                                        If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                                            Messages.Add(CStr(GetField(f, "msgbox_text")))
                                            Dim buttons() As Button = CType(GetField(f, "buttons"), Button())
-                                           Dim pick As Button = buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso b.DialogResult = answer)
+                                           Dim pick As Button = buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso b.Text.Replace("&", "") = answer.ToString())
                                            If pick Is Nothing Then pick = buttons(0)
                                            pick.PerformClick()
                                        ElseIf f.Modal AndAlso f.Visible AndAlso other IsNot Nothing Then
@@ -95,10 +95,16 @@ Public Module Harness
 
     ''' <summary>File/Exit without the question: tray icons removed, form closed.</summary>
     Public Sub ExitTool(ByVal main As SmartTools.FrmMain)
+        StopTimer(main)
         SetField(main, "AllowClose", True)
         main.Close()
         main.Dispose()
         If SmartTools.General.FrProc IsNot Nothing Then SmartTools.General.FrProc.Dispose()
+    End Sub
+
+    ''' <summary>The 6 s timer would go on after the test (the program ends with its window).</summary>
+    Public Sub StopTimer(ByVal main As SmartTools.FrmMain)
+        DirectCast(GetField(main, "MT"), Timer).Stop()
     End Sub
 
     ''' <summary>Runs `action` with this process's stderr (where libcoredll reports) sent to a file; returns what was written.</summary>
