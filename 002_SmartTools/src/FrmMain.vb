@@ -1003,7 +1003,7 @@ Namespace SmartTools
         ''' The licence check runs at most once per calendar day; ActiveDate starts at its default
         ''' value, so the first focus always runs it.
         ''' </summary>
-        Private Sub FrmMain_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus
+        Private Sub FrmMain_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus, MyBase.Activated
             If PermitWork = False Then Exit Sub
             If ActiveDate <> Now().Date() Then
                 ' The date record is written before the check reads it.

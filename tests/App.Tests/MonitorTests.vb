@@ -76,10 +76,9 @@ Public Class MonitorTests
     <Fact>
     Public Sub ATapOnABatteryGaugeOpensThePowerPanelAndOnAMemoryGaugeTheMemoryPanel()
         NewDevice()
-        Dim panel = "/windows/ctlpnl.exe", record = IO.Path.GetTempFileName()
-        IO.Directory.CreateDirectory("/windows")
-        IO.File.WriteAllText(panel, "#!/bin/sh" & vbLf & "echo ""$@"" >> " & record & vbLf)
-        Process.Start("chmod", "+x " & panel).WaitForExit()
+        ' Programs start by their literal path (no MONO_IOMAP), so the stand-in panel is made by the shell.
+        Dim record = IO.Path.GetTempFileName()
+        Process.Start("sh", "-c 'mkdir -p /windows && printf ""#!/bin/sh\necho \""\$*\"" >> " & record & "\n"" > /windows/ctlpnl.exe && chmod +x /windows/ctlpnl.exe'").WaitForExit()
         Using Answering(DialogResult.OK)
             Dim main = StartTool()
             Dim tap = Sub(x As Integer, y As Integer) CallPrivate(main, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
@@ -89,7 +88,7 @@ Public Class MonitorTests
             Assert.Equal({"cplmain.cpl, 3", "cplmain.cpl, 4"}, IO.File.ReadAllLines(record))
             ExitTool(main)
         End Using
-        IO.File.Delete(panel)
+        Process.Start("rm", "/windows/ctlpnl.exe").WaitForExit()
     End Sub
 
     <Theory>
