@@ -70,28 +70,32 @@ namespace OpenNETCF.Diagnostics
 
 namespace OpenNETCF.ToolHelp
 {
+    /// <summary>A snapshot of a process, as ToolHelp takes it: name and id as they were then.</summary>
     public class Process
     {
-        private readonly System.Diagnostics.Process _process;
+        public string ProcessName { get; private set; }
 
-        private Process(System.Diagnostics.Process process)
-        {
-            _process = process;
-        }
+        /// <summary>The process id, as the device's process handle.</summary>
+        public IntPtr Handle { get; private set; }
 
         public static Process[] GetProcesses()
         {
-            return System.Diagnostics.Process.GetProcesses().Select(p => new Process(p)).ToArray();
+            var list = new List<Process>();
+            foreach (var p in System.Diagnostics.Process.GetProcesses())
+                try
+                {
+                    list.Add(new Process { ProcessName = p.ProcessName, Handle = new IntPtr(p.Id) });
+                }
+                catch (InvalidOperationException)
+                {
+                    // it ended while the snapshot was taken
+                }
+            return list.ToArray();
         }
-
-        public string ProcessName { get { return _process.ProcessName; } }
-
-        /// <summary>The process id, as the device's process handle.</summary>
-        public IntPtr Handle { get { return new IntPtr(_process.Id); } }
 
         public void Kill()
         {
-            _process.Kill();
+            System.Diagnostics.Process.GetProcessById(Handle.ToInt32()).Kill();
         }
     }
 }

@@ -175,9 +175,26 @@ int32_t CreateProcess(const char *image, const char *cmd, void *pa, void *ta, in
 
 /* ---------- windows: X11 top-level windows ---------- */
 static Display *dpy;
+static int ignore(Display *d, XErrorEvent *e) { return 0; } /* a window that went away: the call just fails */
 static Display *display(void) {
-    if (!dpy) { XInitThreads(); dpy = XOpenDisplay(NULL); }
+    if (!dpy) { XInitThreads(); XSetErrorHandler(ignore); dpy = XOpenDisplay(NULL); }
     return dpy;
+}
+
+/* A window manager's frame holds the program's own window: the one with WM_STATE. */
+static Window client(Window w, int depth) {
+    Atom type;
+    int fmt;
+    unsigned long n, after;
+    unsigned char *p = NULL;
+    Window root, parent, *kids = NULL, found = 0;
+    unsigned int nk = 0;
+    if (XGetWindowProperty(dpy, w, XInternAtom(dpy, "WM_STATE", False), 0, 0, False, AnyPropertyType, &type, &fmt, &n, &after, &p) == Success && p) XFree(p);
+    if (type != None || depth == 0) return type != None ? w : 0;
+    if (XQueryTree(dpy, w, &root, &parent, &kids, &nk))
+        for (unsigned int i = 0; i < nk && !found; i++) found = client(kids[i], depth - 1);
+    if (kids) XFree(kids);
+    return found;
 }
 
 static int toplevels(Window **list) {
@@ -185,6 +202,10 @@ static int toplevels(Window **list) {
     unsigned int n = 0;
     *list = NULL;
     if (!display() || !XQueryTree(dpy, DefaultRootWindow(dpy), &root, &parent, list, &n)) return 0;
+    for (unsigned int i = 0; i < n; i++) {
+        Window c = client((*list)[i], 2);
+        if (c) (*list)[i] = c;
+    }
     /* X lists bottom first; Windows' order is top first. */
     for (unsigned int i = 0; i < n / 2; i++) { Window t = (*list)[i]; (*list)[i] = (*list)[n - 1 - i]; (*list)[n - 1 - i] = t; }
     return (int)n;
@@ -288,7 +309,15 @@ intptr_t SendMessage(intptr_t hwnd, int32_t msg, int32_t wparam, int32_t lparam)
 }
 
 int32_t SetForegroundWindow(intptr_t hwnd) {
+    XEvent e = { 0 };
     if (!display() || !hwnd) return 0;
+    /* Ask a window manager to activate it (_NET_ACTIVE_WINDOW); without one, raise and focus it. */
+    e.xclient.type = ClientMessage;
+    e.xclient.window = (Window)hwnd;
+    e.xclient.message_type = XInternAtom(dpy, "_NET_ACTIVE_WINDOW", False);
+    e.xclient.format = 32;
+    e.xclient.data.l[0] = 2;
+    XSendEvent(dpy, DefaultRootWindow(dpy), False, SubstructureRedirectMask | SubstructureNotifyMask, &e);
     XRaiseWindow(dpy, (Window)hwnd);
     XSetInputFocus(dpy, (Window)hwnd, RevertToParent, CurrentTime);
     XFlush(dpy);
@@ -336,7 +365,7 @@ intptr_t CreateCompatibleBitmap(intptr_t hdc, int32_t w, int32_t h) { return (in
 int32_t DeleteObject(intptr_t obj) { if (obj > 64) free((void *)obj); return 1; }
 intptr_t GetStockObject(int32_t which) { return which + 1; }
 uint32_t GetPaletteEntries(intptr_t pal, uint32_t start, uint32_t n, int32_t *entries) {
-    memset(entries, 0, n * sizeof(int32_t)); /* every entry asked for, all black: icons come out blank */
+    memset(entries, 0xFF, n * sizeof(int32_t)); /* every entry asked for, all white: icons come out blank */
     return n;
 }
 uint32_t GetSystemPaletteEntries(intptr_t hdc, uint32_t start, uint32_t n, int32_t *entries) { return GetPaletteEntries(0, start, n, entries); }
