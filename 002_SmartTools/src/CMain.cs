@@ -80,7 +80,7 @@ namespace SmartTools {
             PipeServer = new NamedPipeServerStream(ThisGuid, PipeDirection.In, 1, PipeTransmissionMode.Message, PipeOptions.Asynchronous);
             PipeServer.BeginWaitForConnection(new AsyncCallback(MessageReceived), DateTime.Now.Ticks);
 
-            if (bPopup) _MainForm.Popup(PluginName);
+            _MainForm.Popup(PluginName);
         }
 
         //the callback function for the pipe client to send data to the client
