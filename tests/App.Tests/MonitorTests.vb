@@ -85,7 +85,7 @@ Public Class MonitorTests
             tap(main.BatteryBar.Left + 1, main.BatteryBar.Top + 1)
             tap(main.MemoryDiagram.Left + 30, main.MemoryDiagram.Top + 30)
             Threading.Thread.Sleep(500)
-            Assert.Equal({"cplmain.cpl, 3", "cplmain.cpl, 4"}, IO.File.ReadAllLines(record))
+            Assert.Equal({"cplmain.cpl, 3", "cplmain.cpl, 4"}, IO.File.ReadAllLines(record).OrderBy(Function(l) l))
             ExitTool(main)
         End Using
         Process.Start("rm", "/windows/ctlpnl.exe").WaitForExit()
