@@ -77,7 +77,7 @@ namespace SmartTools {
             PluginName = Encoding.UTF8.GetString(MessageBuffer, 0, MessageBuffer.Length).Trim(new char[] { '\0' });
             PipeServer.Close();
 
-            PipeServer = new NamedPipeServerStream(ThisGuid, PipeDirection.In, 1, PipeTransmissionMode.Message, PipeOptions.Asynchronous);
+            PipeServer = new NamedPipeServerStream(ThisGuid, PipeDirection.In, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
             PipeServer.BeginWaitForConnection(new AsyncCallback(MessageReceived), DateTime.Now.Ticks);
 
             _MainForm.Popup(PluginName);
