@@ -183,7 +183,7 @@ static Display *display(void) {
 
 /* A window manager's frame holds the program's own window: the one with WM_STATE. */
 static Window client(Window w, int depth) {
-    Atom type;
+    Atom type = None;
     int fmt;
     unsigned long n, after;
     unsigned char *p = NULL;
