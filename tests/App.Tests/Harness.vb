@@ -85,6 +85,14 @@ Public Module Harness
         Return timer
     End Function
 
+    ''' <summary>For Answering: each other modal form's title goes into `titles`, and the form is closed.</summary>
+    Public Function ClosingInto(ByVal titles As List(Of String)) As Action(Of Form)
+        Return Sub(f As Form)
+                   titles.Add(f.Text)
+                   f.Close()
+               End Sub
+    End Function
+
     ''' <summary>Starts the tool as FrmMain.Main does, without a message loop of its own.</summary>
     Public Function StartTool() As SmartTools.FrmMain
         Dim main As New SmartTools.FrmMain
