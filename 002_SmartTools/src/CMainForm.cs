@@ -81,6 +81,8 @@ namespace SmartTools {
             _MainFunctions.LoadConfig();
 
             CNotifier.ToolTipEnabled = (CMainFunctions.Config.General.NotifyToolTip == 1) ? true : false;            
+            tmpRight = CMainFunctions.Config.General.XPos + CMainFunctions.Config.General.Width;
+            tmpBottom = CMainFunctions.Config.General.YPos + CMainFunctions.Config.General.Height;
             Left = CMainFunctions.Config.General.XPos;
             Top = CMainFunctions.Config.General.YPos;
             Width = CMainFunctions.Config.General.Width;

@@ -84,6 +84,14 @@ public class WindowTests
     }
 
     [Fact]
+    public void StartingDockedAtTheTopLeftKeepsTheSavedSize()
+    {
+        var form = Start("Magnet=1\nXPos=0\nYPos=0\nWidth=700\nHeight=500\n");
+        Assert.Equal(new System.Drawing.Rectangle(0, 0, 700, 500), form.Bounds);
+        form.Dispose();
+    }
+
+    [Fact]
     public void NoDockingWhenSwitchedOff()
     {
         var form = Start("Magnet=0\n");
