@@ -1001,9 +1001,9 @@ Namespace SmartTools
 
         ''' <summary>
         ''' The licence check runs at most once per calendar day; ActiveDate starts at its default
-        ''' value, so the first focus always runs it.
+        ''' value, so the first show or focus always runs it.
         ''' </summary>
-        Private Sub FrmMain_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus, MyBase.Activated
+        Private Sub FrmMain_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus, MyBase.Activated, MyBase.Shown
             If PermitWork = False Then Exit Sub
             If ActiveDate <> Now().Date() Then
                 ' The date record is written before the check reads it.

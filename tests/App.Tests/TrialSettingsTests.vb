@@ -1,10 +1,6 @@
 Imports SmartTools.Registry
 
 Public Class TrialSettingsTests
-    Private Shared Sub Activate(ByVal main As SmartTools.FrmMain)
-        CallPrivate(main, "OnActivated", EventArgs.Empty)
-    End Sub
-
     Private Shared Sub InstallDate(ByVal day As Date)
         Dim inserter As New Zapischik.iDateInserter("SOFTWARE\lns\power", "settings", day, "ControlPanel\azdf", "WM", 10)
         Using Answering(DialogResult.OK)
@@ -19,7 +15,7 @@ Public Class TrialSettingsTests
     End Sub
 
     <Fact>
-    Public Sub FirstFocusRecordsTheDateAndTellsOfTheTrialAndAboutShowsTheDaysLeft()
+    Public Sub FirstShowRecordsTheDateAndTellsOfTheTrialAndAboutShowsTheDaysLeft()
         NewDevice()
         Dim about As String = Nothing
         Using Answering(DialogResult.OK, Sub(f As Form)
@@ -27,7 +23,6 @@ Public Class TrialSettingsTests
                                               f.Close()
                                           End Sub)
             Dim main = StartTool()
-            Activate(main)
             Assert.Equal("This is a shareware program with a trial period of 10 days.", Messages.First())
             Assert.Equal(Today.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture), RegistryModule.QueryValue(RegistryModule.HKEY_LOCAL_MACHINE, "SOFTWARE\lns\power", "settings"))
             DirectCast(GetField(main, "ItmAbout"), MenuItem).PerformClick()
@@ -44,7 +39,6 @@ Public Class TrialSettingsTests
         Dim forms As New List(Of String)
         Using Answering(DialogResult.OK, ClosingInto(forms))
             Dim main = StartTool()
-            Activate(main)
             Assert.Equal({"The trial period has expired. Please register."}, Messages)
             Assert.Equal({"About"}, forms)
             Assert.False(main.Visible)
