@@ -324,11 +324,20 @@ int32_t SetForegroundWindow(intptr_t hwnd) {
     return 1;
 }
 
+/* As on the device, only a window of the calling program: the one with the X focus, else its
+   topmost visible top-level window (the one that Show has just shown). */
 intptr_t GetFocus(void) {
-    Window w = 0;
-    int revert;
-    if (display()) XGetInputFocus(dpy, &w, &revert);
-    return w > 1 ? (intptr_t)w : 0;
+    Window w = 0, *list;
+    int revert, n, i;
+    int32_t pid;
+    if (!display()) return 0;
+    XGetInputFocus(dpy, &w, &revert);
+    if (w > 1 && GetWindowThreadProcessId(w, &pid) == getpid()) return (intptr_t)w;
+    n = toplevels(&list);
+    for (w = 0, i = 0; i < n && !w; i++)
+        if (IsWindowVisible(list[i]) && GetWindowThreadProcessId(list[i], &pid) == getpid()) w = list[i];
+    if (list) XFree(list);
+    return (intptr_t)w;
 }
 
 int32_t SetWindowPos(intptr_t hwnd, intptr_t after, int32_t x, int32_t y, int32_t cx, int32_t cy, int32_t flags) {

@@ -31,7 +31,8 @@ Public Class ProcessTests
                 Pick(manager, "xclock")
                 Dim hWnd = CInt(DirectCast(GetField(manager, "LvProc"), ListView).FocusedItem.SubItems(1).Text)
                 Press(manager, "BtnSwitch")
-                Assert.Equal(hWnd, OpenNETCF.Win32.Win32Window.GetFocus().ToInt32())
+                Dim desktop = DirectCast(CallPrivate(manager, "GetDesktopWindow"), IntPtr)
+                Assert.Equal(hWnd, OpenNETCF.Win32.Win32Window.GetWindow(desktop, OpenNETCF.Win32.Win32Window.GetWindowParam.GW_HWNDFIRST).ToInt32())
 
                 Press(manager, "BtnStop")
                 Assert.True(clock.WaitForExit(3000))
