@@ -379,18 +379,22 @@ Namespace SmartTools
             Dim g As Graphics
             Dim h As Bitmap
             Try
-                ' The card menu is rebuilt on every update, so inserted or removed cards show up
-                ' on the next tick; each item's id is its position in this list.
-                MnuCards.MenuItems.Clear()
-                For Each s In OpenNETCF.IO.StorageCard.GetStorageCardNames()
-                    ' The id passed to the item becomes SelectedCard when it is clicked, so it has
-                    ' to equal the item's index in MnuCards.
-                    mi = New ExtMenuItem(i)
-                    mi.Text = s
-                    AddHandler mi.ItemClick, AddressOf MenuCards_Click
-                    MnuCards.MenuItems.Add(mi)
-                    i = i + 1
-                Next
+                ' The card menu is rebuilt on the update where the cards differ from its items, so
+                ' inserted or removed cards show up on the next tick and an open menu keeps its
+                ' items; each item's id is its position in this list.
+                Dim names() As String = OpenNETCF.IO.StorageCard.GetStorageCardNames()
+                If Not names.SequenceEqual(From m As MenuItem In MnuCards.MenuItems Select m.Text) Then
+                    MnuCards.MenuItems.Clear()
+                    For Each s In names
+                        ' The id passed to the item becomes SelectedCard when it is clicked, so it
+                        ' has to equal the item's index in MnuCards.
+                        mi = New ExtMenuItem(i)
+                        mi.Text = s
+                        AddHandler mi.ItemClick, AddressOf MenuCards_Click
+                        MnuCards.MenuItems.Add(mi)
+                        i = i + 1
+                    Next
+                End If
                 ' A non-zero item count converts to True, so this branch runs only when at least
                 ' one card is present.
                 If MnuCards.MenuItems.Count Then
@@ -398,7 +402,7 @@ Namespace SmartTools
                     If SelectedCard > MnuCards.MenuItems.Count - 1 Then
                         SelectedCard = 0
                     End If
-                    MnuCards.MenuItems(SelectedCard).Checked = True
+                    For Each mi In MnuCards.MenuItems : mi.Checked = (mi.Index = SelectedCard) : Next
                     Sel = MnuCards.MenuItems(SelectedCard).Text
                     LblCF.Text = Sel
                     StorageCardDiagram.TotalNumberOfGrades = 100
