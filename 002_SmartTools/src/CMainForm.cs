@@ -135,6 +135,7 @@ namespace SmartTools {
 
         private void CMainForm_Resize(object sender, EventArgs e) {
 
+            if (tmpRight == 0 && tmpBottom == 0) return; // Load has not set the saved bounds yet (scaling in InitializeComponent)
             int m = CMainFunctions.Config.General.MagnetRange;
             if (CMainFunctions.Config.General.EnableMagnet == 1 && this.WindowState != FormWindowState.Minimized) {
                 if (Screen.PrimaryScreen.WorkingArea.Width > Width && Screen.PrimaryScreen.WorkingArea.Height > Height) {

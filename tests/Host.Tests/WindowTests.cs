@@ -16,7 +16,10 @@ public class WindowTests
         Assert.Equal("SmartTools 1.0.0", form.Text);
         Assert.Equal(new System.Drawing.Rectangle(25, 25, 640, 480), form.Bounds);
         Assert.True(Get<NotifyIcon>(form, "SysTray").Visible);
-        Assert.Equal(CMainFunctions.DEFAULTSTATUS, Get<Label>(form, "lblNotify").Text);
+        var status = Get<Label>(form, "lblNotify");
+        Assert.Equal(CMainFunctions.DEFAULTSTATUS, status.Text);
+        Assert.True(form.ClientRectangle.Contains(status.Bounds));
+        Assert.True(Get<TabControl>(form, "MainTabControl").Bottom <= status.Top);
         Assert.Equal(ProcessPriorityClass.BelowNormal, Process.GetCurrentProcess().PriorityClass);
 
         form.Bounds = new System.Drawing.Rectangle(200, 150, 700, 500);
