@@ -177,7 +177,7 @@ namespace SmartTools
 			// txtMagnetRange
 			// 
 			this.txtMagnetRange.Location = new System.Drawing.Point(189, 42);
-			this.txtMagnetRange.MaxLength = 2;
+			this.txtMagnetRange.MaxLength = 3;
 			this.txtMagnetRange.Name = "txtMagnetRange";
 			this.txtMagnetRange.Size = new System.Drawing.Size(23, 20);
 			this.txtMagnetRange.TabIndex = 7;

@@ -110,6 +110,11 @@ public class PluginTests
                 Call(f, "txtMagnetRange_Leave", range, EventArgs.Empty);
                 Assert.Equal("15", range.Text);
             }
+            range.Text = "";
+            foreach (char typed in "100")
+                Call(range, "WndProc", Message.Create(range.Handle, 0x0102, (IntPtr)typed, IntPtr.Zero)); // WM_CHAR
+            Call(f, "txtMagnetRange_Leave", range, EventArgs.Empty);
+            Assert.Equal("100", range.Text);
             Get<CheckedListBox>(f, "lstPlugins").SetItemChecked(0, false);
             Get<CheckBox>(f, "chkTray").Checked = true;
         }, "btAbort");
