@@ -35,6 +35,7 @@ namespace SmartTools {
             _MainFunctions = new CMainFunctions(this);
 
             InitializeComponent();
+            components.Add(SysTray); // disposed with the form (Mono's NotifyIcon(IContainer) does not add itself)
 
             _Messages = new CNotifier(lblNotify, CMainFunctions.DEFAULTSTATUS);
             _Updater = new CUpdater(AppVersion,

@@ -56,9 +56,12 @@ public class WindowTests
         Assert.False(form.Visible);
         Click(form, "ctxMnuShow");
         Assert.True(form.Visible);
+        bool trayDisposed = false;
+        Get<NotifyIcon>(form, "SysTray").Disposed += (s, e) => trayDisposed = true;
         Click(form, "ctxMnuExit");
         Assert.False(form.Visible);
         form.Dispose();
+        Assert.True(trayDisposed);
     }
 
     [Theory]
