@@ -49,15 +49,15 @@ namespace SmartTools {
             ThisEWH = new System.Threading.EventWaitHandle(false, System.Threading.EventResetMode.AutoReset, ThisGuid, out bIsYourOnlyCopy);
 
             if (bIsYourOnlyCopy) { //server/receiver
-                PipeServer = new NamedPipeServerStream(ThisGuid, PipeDirection.In, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
-                PipeServer.BeginWaitForConnection(new AsyncCallback(MessageReceived), DateTime.Now.Ticks);
-
                 Application.EnableVisualStyles();
                 Application.SetCompatibleTextRenderingDefault(false);
 
                 _MainForm = new CMainForm(bStartup, bPopup);
                 _MainForm.ShowPluginName = PluginName;
                 
+                PipeServer = new NamedPipeServerStream(ThisGuid, PipeDirection.In, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
+                PipeServer.BeginWaitForConnection(new AsyncCallback(MessageReceived), DateTime.Now.Ticks);
+
                 Application.Run(_MainForm);
             } else { //client/sender
                 bStartup = false;

@@ -91,12 +91,12 @@ namespace SmartTools
 		}
 		
 		/// <summary>
-		/// Empty text, or a value outside 5..100, reverts to the stored MagnetRange. A bad entry is
+		/// Empty text, text that is no number, or a value outside 5..100, reverts to the stored MagnetRange. A bad entry is
 		/// never kept once the box loses focus.
 		/// </summary>
 		void txtMagnetRange_Leave(object sender, EventArgs e)
 		{
-			if ((txtMagnetRange.Text == "" || int.Parse(txtMagnetRange.Text) < 5 || int.Parse(txtMagnetRange.Text) > 100))
+			if ((txtMagnetRange.Text == "" || !int.TryParse(txtMagnetRange.Text, out int range) || range < 5 || range > 100))
 			{
 				txtMagnetRange.Text = CMainFunctions.Config.General.MagnetRange.ToString();
 			}
@@ -109,6 +109,7 @@ namespace SmartTools
 		void btOk_Click(object sender, EventArgs e)
 		{
 			// Config aufbauen
+			txtMagnetRange_Leave(txtMagnetRange, EventArgs.Empty); // Enter (AcceptButton) does not leave the box
 			if (rbAutoStart1.Checked == true) {
 				CMainFunctions.Config.General.AutoStart = 0;
 			}

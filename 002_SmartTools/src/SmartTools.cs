@@ -254,6 +254,7 @@ namespace SmartTools
             }
             else
                 _TTLongMsg.Active = false;
+            g.Dispose();
         }
 
         public void AddMessage(String p_Message)
@@ -643,8 +644,8 @@ namespace SmartTools
 
             try
             {
-                int actVersion = int.Parse(_AppVersion.Split(new char[] { '.' }, 3)[0] + _AppVersion.Split(new char[] { '.' }, 3)[1] + _AppVersion.Split(new char[] { '.' }, 3)[2]);
-                int newVersion = int.Parse(e.Result.Split(new char[] { '.' }, 3)[0] + e.Result.Split(new char[] { '.' }, 3)[1] + e.Result.Split(new char[] { '.' }, 3)[2]);
+                Version actVersion = new Version(int.Parse(_AppVersion.Split(new char[] { '.' }, 3)[0]), int.Parse(_AppVersion.Split(new char[] { '.' }, 3)[1]), int.Parse(_AppVersion.Split(new char[] { '.' }, 3)[2]));
+                Version newVersion = new Version(int.Parse(e.Result.Split(new char[] { '.' }, 3)[0]), int.Parse(e.Result.Split(new char[] { '.' }, 3)[1]), int.Parse(e.Result.Split(new char[] { '.' }, 3)[2]));
                 if (newVersion > actVersion && OnNewVersion != null)
                 {
                     // Event des Updater-Dialogfensters aufrufen.
@@ -657,7 +658,8 @@ namespace SmartTools
             catch (Exception ex)
             {
                 Console.WriteLine("Fehler in _WC_DownloadVersionStringCompleted(): " + ex.Message);
-                throw ex;
+                if (OnError != null)
+                    OnError(ex.Message);
             }
         }
 

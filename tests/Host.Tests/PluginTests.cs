@@ -81,11 +81,13 @@ public class PluginTests
             list.SelectedIndex = 1;
             Get<Button>(f, "btMoveUp").PerformClick();
             Get<CheckBox>(f, "chkTray").Checked = true;
+            Get<TextBox>(f, "txtMagnetRange").Text = "abc";
         });
         Assert.Equal(new[] { "Clock" }, Tabs(form));
         Assert.Equal(new[] { "Save", "Cleanup" }, Trace("Notes").Skip(3));
         string[] ini = File.ReadAllLines(Ini);
         Assert.Contains("UseTray=1", ini);
+        Assert.Contains("MagnetRange=15", ini);
         Assert.True(Array.IndexOf(ini, "Clock=1") < Array.IndexOf(ini, "Notes=0"));
         form.Dispose();
 
@@ -104,7 +106,7 @@ public class PluginTests
         Options(form, f =>
         {
             var range = Get<TextBox>(f, "txtMagnetRange");
-            foreach (string bad in new[] { "3", "", "101" })
+            foreach (string bad in new[] { "3", "", "101", "abc" })
             {
                 range.Text = bad;
                 Call(f, "txtMagnetRange_Leave", range, EventArgs.Empty);

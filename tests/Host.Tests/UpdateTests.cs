@@ -81,14 +81,19 @@ public class UpdateTests : IDisposable
         form.Dispose();
     }
 
-    [Fact]
-    public void AServerErrorIsAMessage()
+    [Theory]
+    [InlineData(null)]
+    [InlineData("1.0")]
+    public void AServerErrorOrAVersionFileWithoutAVersionIsAMessage(string served)
     {
+        if (served != null)
+            Serve(served);
         var form = Start();
         Click(form, "mnuUpdateCheck");
         var status = Get<Label>(form, "lblNotify");
         WaitFor(() => status.Text.Contains("Fehler"));
         Assert.Contains("Ein Fehler ist beim Update-Vorgang aufgetreten", status.Text);
+        Assert.Empty(status.Controls);
         form.Dispose();
     }
 
@@ -111,15 +116,16 @@ public class UpdateTests : IDisposable
     }
 
     [Theory]
-    [InlineData("1.0.10", true)]
-    [InlineData("2.0.0", true)]
-    [InlineData("1.0.0", false)]
-    [InlineData("0.9.9", false)]
-    public void VersionComparison(string served, bool newer)
+    [InlineData("1.0.0", "1.0.10", true)]
+    [InlineData("1.0.0", "2.0.0", true)]
+    [InlineData("1.0.0", "1.0.0", false)]
+    [InlineData("1.0.0", "0.9.9", false)]
+    [InlineData("1.2.10", "1.3.0", true)]
+    public void VersionComparison(string installed, string served, bool newer)
     {
         Serve(served);
         bool? found = null;
-        var updater = new CUpdater("1.0.0", "http://freeware.example/SmartTools/Updates", "/opt/x/SmartToolsHost.exe", "Version.txt", "SmartUpdater.exe", "SmartToolsHost.exe");
+        var updater = new CUpdater(installed, "http://freeware.example/SmartTools/Updates", "/opt/x/SmartToolsHost.exe", "Version.txt", "SmartUpdater.exe", "SmartToolsHost.exe");
         updater.OnNewVersion += v => found = true;
         updater.OnNoNewVersion += () => found = false;
         updater.CheckUpdate();
