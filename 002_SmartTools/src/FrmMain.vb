@@ -275,8 +275,8 @@ Namespace SmartTools
                         imAttr.SetColorKey(hIcon.GetPixel(0, 0), hIcon.GetPixel(0, 0))
                         g.DrawImage(hIcon, New Rectangle(BatteryBar.Left - 35, BatteryBar.Top + 50, 32, 32), 0, 0, 32, 32, GraphicsUnit.Pixel, imAttr)
                         imAttr = Nothing
-                        hIcon.Dispose()
                     End If
+                    hIcon.Dispose()
                     g.Dispose()
                 End If
             Catch wne As OpenNETCF.Win32.WinAPIException
@@ -310,6 +310,7 @@ Namespace SmartTools
                 If Me.Visible Then
                     g = Graphics.FromImage(RC)
                     BackupBatteryBar.Refresh(g)
+                    g.Dispose()
                     LblBackupPerc.Text = BatteryInfo.BackupBatteryLife.StringValue
                 End If
             Catch wne As OpenNETCF.Win32.WinAPIException
@@ -330,7 +331,9 @@ Namespace SmartTools
                 ' Free MB divided by one percent of total MB gives the free percentage; the MB
                 ' divisions cancel out. Example: 30 MB free of 120 MB gives 30 / 1.2 = 25.
                 StorageDiagram.ActualNumberOfGrades = StorageInfo.FreeStorage / 1024 / 1024 / (StorageInfo.TotalStorage / 1024 / 1024 / 100)
-                StorageDiagram.Refresh(Graphics.FromImage(RC))
+                g = Graphics.FromImage(RC)
+                StorageDiagram.Refresh(g)
+                g.Dispose()
                 If SizeSwitch = SizeType.Percent Then
                     LblStorPerc.Text = StorageDiagram.ActualNumberOfGrades & "% free"
                 Else
@@ -409,7 +412,9 @@ Namespace SmartTools
                     ' Same percentage formula as internal storage, applied to the selected card.
                     ' Example: 64 MB free of 256 MB gives 64 / 2.56 = 25.
                     StorageCardDiagram.ActualNumberOfGrades = ((OpenNETCF.IO.StorageCard.GetDiskFreeSpace(Sel).TotalFreeBytes / 1024 / 1024) / (OpenNETCF.IO.StorageCard.GetDiskFreeSpace(Sel).TotalBytes / 1024 / 1024 / 100))
-                    StorageCardDiagram.Refresh(Graphics.FromImage(RC))
+                    g = Graphics.FromImage(RC)
+                    StorageCardDiagram.Refresh(g)
+                    g.Dispose()
                     If SizeSwitch = SizeType.Percent Then
                         LblCFPerc.Text = StorageCardDiagram.ActualNumberOfGrades & "% free"
                     Else
@@ -453,7 +458,9 @@ Namespace SmartTools
                 MemoryInfo = New Memory
                 MemoryDiagram.TotalNumberOfGrades = 100
                 MemoryDiagram.ActualNumberOfGrades = MemoryInfo.FreeMemory / 1024 / 1024 / (MemoryInfo.TotalMemory / 1024 / 1024 / 100)
-                MemoryDiagram.Refresh(Graphics.FromImage(RC))
+                g = Graphics.FromImage(RC)
+                MemoryDiagram.Refresh(g)
+                g.Dispose()
                 If SizeSwitch = SizeType.Percent Then
                     LblMemPerc.Text = MemoryDiagram.ActualNumberOfGrades & "% free"
                 Else
@@ -523,6 +530,7 @@ Namespace SmartTools
                 imAttr = New ImageAttributes
                 imAttr.SetColorKey(hIcon.GetPixel(0, 0), hIcon.GetPixel(0, 0))
                 g.DrawImage(hIcon, New Rectangle(BatteryBar.Left + 30, BatteryBar.Top + 50, 32, 32), 0, 0, 32, 32, GraphicsUnit.Pixel, imAttr)
+                hIcon.Dispose()
 
                 hIcon = New Bitmap(asm.GetManifestResourceStream("SmartTools.backbattery.gif"))
                 imAttr = New ImageAttributes
@@ -821,7 +829,7 @@ Namespace SmartTools
                 pi = New ProcessInfo
             End If
             res = FrmMain.CreateProcess(ExeName, CmdLine, IntPtr.Zero, IntPtr.Zero, 0, flags, IntPtr.Zero, IntPtr.Zero, sa, pi)
-            Return True
+            Return res <> 0
         End Function
 
         ''' <summary>
@@ -870,13 +878,13 @@ Namespace SmartTools
             g.DrawImage(hIcon, 0, 0)
             g.DrawImage(hIcon, 120, 0)
             g.Dispose()
+            hIcon.Dispose()
             ' ObjectLoaded is set only after Load has added the tray icons, so the gauge updates,
             ' which also modify those icons, never run before the icons exist.
             If ObjectLoaded = True Then UpdateDeviceData()
             Legends()
             Dim nG As Graphics = e.Graphics
             nG.DrawImage(RC, 0, 0)
-            nG.Dispose()
         End Sub
 
         ''' <summary>

@@ -149,7 +149,7 @@ Public Class FrmProcess
         g.DrawLine(New Pen(Color.White), 90, 275, 90, 295)
         g.DrawLine(New Pen(Color.White), 149, 275, 149, 295)
         g.DrawLine(New Pen(Color.White), 200, 275, 200, 295)
-        g.Dispose()
+        bmpBar.Dispose()
     End Sub
 
     Private Sub rPr_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rPr.CheckedChanged

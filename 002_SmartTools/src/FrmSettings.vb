@@ -106,7 +106,7 @@ Public Class FrmSettings
         Dim bmpBar As New Bitmap(asm.GetManifestResourceStream("SmartTools.bar.gif"))
         g.DrawImage(bmpBar, 0, 0)
         g.DrawImage(bmpBar, 120, 0)
-        g.Dispose()
+        bmpBar.Dispose()
     End Sub
 End Class
 End Namespace

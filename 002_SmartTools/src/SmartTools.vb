@@ -92,13 +92,13 @@ Public Class Battery
             wBackupBatteryLife.StringValue = String.Format("{0}%", PowerStatus.BackupBatteryLifePercent)
 
             Dim tmpColor As BatteryColor
-            ' Backup battery bands: 50 and above is green, 20 to 49 is yellow, 1 to 19 is red.
+            ' Backup battery bands: 50 and above is green, 20 to 49 is yellow, 0 to 19 is red.
             Select Case PowerStatus.BackupBatteryLifePercent
                 Case Is >= 50
                     tmpColor = BatteryColor.Green
                 Case Is >= 20
                     tmpColor = BatteryColor.Yellow
-                Case Is > 0
+                Case Is >= 0
                     tmpColor = BatteryColor.Red
             End Select
             wBackupBatteryLife.ColorValue = tmpColor
@@ -113,14 +113,14 @@ Public Class Battery
             wMainBatteryLife.StringValue = String.Format("{0}%", PowerStatus.BatteryLifePercent)
 
             Dim tmpColor As BatteryColor
-            ' Main battery bands: 50 and above is green, 21 to 49 is yellow, 1 to 20 is red. For
+            ' Main battery bands: 50 and above is green, 21 to 49 is yellow, 0 to 20 is red. For
             ' example, 20% rates red here.
             Select Case PowerStatus.BatteryLifePercent
                 Case Is >= 50
                     tmpColor = BatteryColor.Green
                 Case Is >= 21
                     tmpColor = BatteryColor.Yellow
-                Case Is > 0
+                Case Is >= 0
                     tmpColor = BatteryColor.Red
             End Select
             wMainBatteryLife.ColorValue = tmpColor
@@ -249,16 +249,19 @@ Public Class ClsBatMemBar
         imAttr.SetColorKey(btBat.GetPixel(0, 0), btBat.GetPixel(0, 0))
         ' Icons are drawn at 16x16 on an 18-pixel pitch, at x = 2, 20 and 38.
         g.DrawImage(btBat, New Rectangle(2, 2, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+        btBat.Dispose()
 
         Dim btMem As New System.Drawing.Bitmap(asm.GetManifestResourceStream("SmartTools.m_green.gif"))
         imAttr = New ImageAttributes
         imAttr.SetColorKey(btMem.GetPixel(0, 0), btMem.GetPixel(0, 0))
         g.DrawImage(btMem, New Rectangle(20, 2, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+        btMem.Dispose()
 
         Dim btStor As New System.Drawing.Bitmap(asm.GetManifestResourceStream("SmartTools.st_green.gif"))
         imAttr = New ImageAttributes
         imAttr.SetColorKey(btStor.GetPixel(0, 0), btStor.GetPixel(0, 0))
         g.DrawImage(btStor, New Rectangle(38, 2, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+        btStor.Dispose()
 
         g.Dispose()
     End Sub

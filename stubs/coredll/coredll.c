@@ -129,10 +129,11 @@ int32_t RegQueryValueExW(int32_t hkey, const char *name, int32_t res, int32_t *t
     RegVal *v = find(keys[hkey - 1], name ? name : "");
     if (!v) return 2;
     if ((intptr_t)type > 4096) *type = v->type;
-    int32_t need = (int32_t)strlen(v->data) + 1;
+    int32_t need = v->type == 4 ? 4 : (int32_t)strlen(v->data) + 1; /* REG_DWORD: the number */
     if (data > 4096 && (intptr_t)len > 4096) {
         if (*len < need) return 234; /* ERROR_MORE_DATA */
-        memcpy((char *)data, v->data, need);
+        if (v->type == 4) *(int32_t *)data = atoi(v->data);
+        else memcpy((char *)data, v->data, need);
     }
     if ((intptr_t)len > 4096) *len = need;
     return 0;

@@ -11,6 +11,7 @@ Public Class CommandTests
             main = StartTool()
         End Using
         Dim dialogs As New List(Of String)
+        Dim bounds = main.Bounds
         Using Answering(DialogResult.OK, Sub(f As Form)
                                               dialogs.Add(CStr(GetField(f, "LblMessage").Text) & "|" & CStr(GetField(f, "BtnOK").Text) & "|" & CStr(GetField(f, "BtnCancel").Text))
                                               Answer("BtnCancel")(f)
@@ -18,6 +19,8 @@ Public Class CommandTests
             Assert.Equal("", NativeStderr(Sub() ClickTray(main, "trayResetIcon")))
         End Using
         Assert.Equal({"This will perform a soft reset. Make sure to save your work before.|Yes|No"}, dialogs)
+        Pump()
+        Assert.Equal(bounds, main.Bounds)
         Using Answering(DialogResult.OK, Answer("BtnOK"))
             Assert.Equal("coredll: KernelIoControl 0x0101003C" & vbLf, NativeStderr(Sub() ClickTray(main, "trayResetIcon")))
         End Using

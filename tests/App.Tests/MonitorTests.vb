@@ -102,6 +102,7 @@ Public Class MonitorTests
     <InlineData(50, 0, 50, 0)>
     <InlineData(21, 1, 20, 1)>
     <InlineData(20, 2, 19, 2)>
+    <InlineData(0, 2, 0, 2)>
     Public Sub BatteryColourBands(ByVal main As Integer, ByVal mainColour As Integer, ByVal backup As Integer, ByVal backupColour As Integer)
         NewDevice(DefaultState.Replace("MainBattery=80", "MainBattery=" & main).Replace("BackupBattery=30", "BackupBattery=" & backup))
         Dim battery As New Battery

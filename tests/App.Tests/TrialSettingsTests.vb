@@ -104,6 +104,13 @@ Public Class TrialSettingsTests
     End Sub
 
     <Fact>
+    Public Sub AWholeNumberValueIsStoredAndReadBack()
+        NewDevice()
+        RegistryModule.SetKeyValue(RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "Count", "42", RegistryModule.REG_DWORD)
+        Assert.Equal("42", RegistryModule.QueryValue(RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "Count"))
+    End Sub
+
+    <Fact>
     Public Sub RunAtStartupCopiesTheShortcutAndUncheckingDeletesIt()
         NewDevice()
         IO.Directory.CreateDirectory("/Windows/StartUp")

@@ -41,9 +41,8 @@ Public Class DlgAdv
         wBounds = Bounds
     End Sub
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        ' Takes whichever window has focus when the form loads. That window is moved to the bounds
-        ' given to the constructor.
-        Dim hwnd As System.IntPtr = OpenNETCF.Win32.Win32Window.GetFocus()
+        ' This form's own window is moved to the bounds given to the constructor.
+        Dim hwnd As System.IntPtr = Me.Handle
         OpenNETCF.Win32.Win32Window.SetWindowPos(hwnd, CType(-3, OpenNETCF.Win32.Win32Window.SetWindowPosZOrder), wBounds.X, wBounds.Y, wBounds.Width, wBounds.Height, _
             CType(&H200, OpenNETCF.Win32.Win32Window.SetWindowPosFlags))
         Dim windowStyle As OpenNETCF.Win32.Win32Window.WindowStyle
@@ -88,8 +87,9 @@ Public Class DlgAdv
     Private Sub DlgAdv_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' The image is read from the manifest resource on every paint. It is drawn at (8, 24),
         ' left of the message label at x 48.
-        e.Graphics.DrawImage(New System.Drawing.Bitmap(asm.GetManifestResourceStream("SmartTools.voskl.gif")), 8, 24)
-        e.Graphics.Dispose()
+        Using stream As IO.Stream = asm.GetManifestResourceStream("SmartTools.voskl.gif"), image As New System.Drawing.Bitmap(stream)
+            e.Graphics.DrawImage(image, 8, 24)
+        End Using
     End Sub
 End Class
 End Namespace
