@@ -696,7 +696,15 @@ namespace SmartTools
 
         public void CheckUpdate()
         {
-            _WC.DownloadStringAsync(_VersionURL);
+            try
+            {
+                _WC.DownloadStringAsync(_VersionURL);
+            }
+            catch (Exception ex) // a check or download still running
+            {
+                if (OnError != null)
+                    OnError(ex.Message);
+            }
         }
 
         public void GetUpdaterFile()

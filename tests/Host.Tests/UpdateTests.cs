@@ -98,6 +98,19 @@ public class UpdateTests : IDisposable
     }
 
     [Fact]
+    public void ACheckWhileOneRunsIsAMessageAndTheProgressEndsWithTheFirst()
+    {
+        var form = Start();
+        form.UpdateCheck();
+        form.UpdateCheck();
+        var status = Get<Label>(form, "lblNotify");
+        WaitFor(() => status.Controls.Count == 0);
+        Assert.Empty(status.Controls);
+        Assert.Contains("Ein Fehler ist beim Update-Vorgang aufgetreten", status.Text);
+        form.Dispose();
+    }
+
+    [Fact]
     public void AnUpdaterThatCannotStartIsAMessage()
     {
         Serve("1.0.1", updater: false);
