@@ -5,7 +5,6 @@ using System.Reflection;
 using System.Windows.Forms;
 
 using Welmeren;
-using tls = Welmeren.Tools;
 
 namespace SmartTools {
     //shows the main window of this app
@@ -81,7 +80,7 @@ namespace SmartTools {
 
             _MainFunctions.LoadConfig();
 
-            CNotifier.ToolTipEnabled = (CMainFunctions.Config.General.NotifyToolTip == 1) ? true : false;            
+            CNotifier.ToolTipEnabled = CMainFunctions.Config.General.NotifyToolTip == 1;            
             tmpRight = CMainFunctions.Config.General.XPos + CMainFunctions.Config.General.Width;
             tmpBottom = CMainFunctions.Config.General.YPos + CMainFunctions.Config.General.Height;
             Left = CMainFunctions.Config.General.XPos;
@@ -210,7 +209,7 @@ namespace SmartTools {
         }
 
         private void mnuPlugins_Click(object sender, EventArgs e) {
-            string strBrowserPath = tls.GetBrowserPath();
+            string strBrowserPath = Welmeren.Tools.GetBrowserPath();
             if (strBrowserPath != "") {
             System.Diagnostics.Process.Start(strBrowserPath, @"http://freeware.example/SmartTools/index.php");
         }
@@ -311,8 +310,8 @@ namespace SmartTools {
             }
 
             if (InvokeRequired) {
-                VoidString refVictim = new VoidString(Popup);
-                Invoke(refVictim, new Object[] { p_PluginName });
+                VoidString popup = new VoidString(Popup);
+                Invoke(popup, new Object[] { p_PluginName });
             } else {
                 ctxMnuShow_Click(null, null);
                 foreach (TabPage tmpPage in MainTab.TabPages) {

@@ -23,14 +23,14 @@ namespace SmartTools
 		/// The plugin instance that the MethodInfo entries below are invoked on.
 		/// </summary>
 		private Object _ClassObject;
-		private MethodInfo _MethodObject1;
-		private MethodInfo _MethodObject2;
-		private MethodInfo _MethodObject3;
-		private MethodInfo _MethodObject4;
-		private MethodInfo _MethodObject5;
-		private MethodInfo _MethodObject6;
-		private MethodInfo _MethodObject7;
-		private MethodInfo _MethodObject8;
+		private MethodInfo _MethodAdd;
+		private MethodInfo _MethodInit;
+		private MethodInfo _MethodLoad;
+		private MethodInfo _MethodSave;
+		private MethodInfo _MethodUpdateCheck;
+		private MethodInfo _MethodOptions;
+		private MethodInfo _MethodShowAboutBox;
+		private MethodInfo _MethodCleanup;
 
 		/// <summary>
 		/// Name of Plugin Class.
@@ -80,64 +80,64 @@ namespace SmartTools
 		/// </summary>
 		public MethodInfo MethodAdd
 		{
-			get { return (_MethodObject1); }
-			set { _MethodObject1 = value; }
+			get { return (_MethodAdd); }
+			set { _MethodAdd = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin Init().
 		/// </summary>
 		public MethodInfo MethodInit
 		{
-			get { return (_MethodObject2); }
-			set { _MethodObject2 = value; }
+			get { return (_MethodInit); }
+			set { _MethodInit = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin Load().
 		/// </summary>
 		public MethodInfo MethodLoad
 		{
-			get { return (_MethodObject3); }
-			set { _MethodObject3 = value; }
+			get { return (_MethodLoad); }
+			set { _MethodLoad = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin Save().
 		/// </summary>
 		public MethodInfo MethodSave
 		{
-			get { return (_MethodObject4); }
-			set { _MethodObject4 = value; }
+			get { return (_MethodSave); }
+			set { _MethodSave = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin UpdateCheck().
 		/// </summary>
 		public MethodInfo MethodUpdateCheck
 		{
-			get { return (_MethodObject5); }
-			set { _MethodObject5 = value; }
+			get { return (_MethodUpdateCheck); }
+			set { _MethodUpdateCheck = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin Options().
 		/// </summary>
 		public MethodInfo MethodOptions
 		{
-			get { return (_MethodObject6); }
-			set { _MethodObject6 = value; }
+			get { return (_MethodOptions); }
+			set { _MethodOptions = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin ShowAboutBox().
 		/// </summary>
 		public MethodInfo MethodShowAboutBox
 		{
-			get { return (_MethodObject7); }
-			set { _MethodObject7 = value; }
+			get { return (_MethodShowAboutBox); }
+			set { _MethodShowAboutBox = value; }
 		}
 		/// <summary>
 		/// MethodData for Plugin Cleanup().
 		/// </summary>
 		public MethodInfo MethodCleanup
 		{
-			get { return (_MethodObject8); }
-			set { _MethodObject8 = value; }
+			get { return (_MethodCleanup); }
+			set { _MethodCleanup = value; }
 		}
 		
 		/// <summary>

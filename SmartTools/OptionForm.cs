@@ -1,6 +1,7 @@
 namespace SmartTools
 {
 	using System;
+	using System.Diagnostics;
 	using System.Windows.Forms;
 	using System.Collections.Generic;
 	
@@ -37,13 +38,13 @@ namespace SmartTools
 			txtMagnetRange.Text = CMainFunctions.Config.General.MagnetRange.ToString();
 			chkUpdateCheck.Checked = CMainFunctions.Config.General.UpdateCheck == 1;
 			
-			// The priority values follow the Win32 process priority class codes. Any stored value
+			// The stored priority is a ProcessPriorityClass value. Any stored value
 			// other than these two leaves the designer default, Normal, checked.
-			if (CMainFunctions.Config.General.Priority == (int)0x00008000)
+			if (CMainFunctions.Config.General.Priority == (int)ProcessPriorityClass.AboveNormal)
 			{
 				rbHigher.Checked = true;
 			}
-			if (CMainFunctions.Config.General.Priority == (int)0x00004000)
+			if (CMainFunctions.Config.General.Priority == (int)ProcessPriorityClass.BelowNormal)
 			{
 				rbLower.Checked = true;
 			}
@@ -67,14 +68,14 @@ namespace SmartTools
 		{
 			if (lstPlugins.SelectedIndex > 0)
 			{
-				SwapLIstItems(lstPlugins.SelectedIndex, lstPlugins.SelectedIndex - 1);
+				SwapListItems(lstPlugins.SelectedIndex, lstPlugins.SelectedIndex - 1);
 			}
 		}
 		void btMoveDown_Click(object sender, EventArgs e)
 		{
 			if (lstPlugins.SelectedIndex >= 0 && lstPlugins.SelectedIndex < lstPlugins.Items.Count - 1)
 			{
-				SwapLIstItems(lstPlugins.SelectedIndex, lstPlugins.SelectedIndex + 1);
+				SwapListItems(lstPlugins.SelectedIndex, lstPlugins.SelectedIndex + 1);
 			}
 		}
 		
@@ -125,9 +126,9 @@ namespace SmartTools
 			CMainFunctions.Config.General.EnableMagnet = chkDocking.Checked ? 1 : 0;
 			CMainFunctions.Config.General.MagnetRange = Int32.Parse(txtMagnetRange.Text);
 			CMainFunctions.Config.General.UpdateCheck = chkUpdateCheck.Checked ? 1 : 0;
-			if (rbHigher.Checked == true) CMainFunctions.Config.General.Priority = (int)0x00008000;
-			if (rbNormal.Checked == true) CMainFunctions.Config.General.Priority = (int)0x00000020;
-			if (rbLower.Checked == true) CMainFunctions.Config.General.Priority = (int)0x00004000;
+			if (rbHigher.Checked == true) CMainFunctions.Config.General.Priority = (int)ProcessPriorityClass.AboveNormal;
+			if (rbNormal.Checked == true) CMainFunctions.Config.General.Priority = (int)ProcessPriorityClass.Normal;
+			if (rbLower.Checked == true) CMainFunctions.Config.General.Priority = (int)ProcessPriorityClass.BelowNormal;
 			
 			// Plugins
 			PluginList.Clear();
@@ -151,21 +152,21 @@ namespace SmartTools
 		/// each checkbox moves with its plugin. The selection follows the moved item, so repeated
 		/// clicks keep moving the same plugin.
 		/// </summary>
-		void SwapLIstItems(int p_from, int p_to)
+		void SwapListItems(int p_from, int p_to)
 		{
 			object from = lstPlugins.Items[p_from];
 			object to = lstPlugins.Items[p_to];
 			
-			bool http_from = lstPlugins.GetItemChecked(p_from);
-			bool http_to = lstPlugins.GetItemChecked(p_to);
+			bool checked_from = lstPlugins.GetItemChecked(p_from);
+			bool checked_to = lstPlugins.GetItemChecked(p_to);
 			
 			lstPlugins.Items[p_to] = from;
 			lstPlugins.Items[p_from] = to;
 			
-			lstPlugins.SetItemChecked(p_to, http_from);
-			lstPlugins.SetItemChecked(p_from, http_to);
+			lstPlugins.SetItemChecked(p_to, checked_from);
+			lstPlugins.SetItemChecked(p_from, checked_to);
 			
-			lstPlugins.SelectedIndex = p_to;;
+			lstPlugins.SelectedIndex = p_to;
 		}
 		#endregion
 	}

@@ -402,7 +402,7 @@ namespace SmartTools
         public int WidthDefault = 640;
         public int HeightDefault = 480;
         public int WindowStateDefault = 0;
-        public int PriorityDefault = 16384;
+        public int PriorityDefault = (int)ProcessPriorityClass.BelowNormal;
         public int AutoStartDefault = 0;
         public int TrayDefault = 0;
         public int UpdateCheckDefault = 1;
