@@ -158,17 +158,17 @@ namespace HIconToIcon
 			SHGetFileInfo(FileName, 0, aByteSmall, (uint)aByteSmall.Length, SHGFI_ICON_SM);
 
 			// The first four bytes of the returned file info hold the icon handle.
-			IntPtr pClickOnceIcon = new IntPtr(BitConverter.ToInt32(aByte, 0));
-			IntPtr pClickOnceIconSmall = new IntPtr(BitConverter.ToInt32(aByteSmall, 0));
+			IntPtr hIconLarge = new IntPtr(BitConverter.ToInt32(aByte, 0));
+			IntPtr hIconSmall = new IntPtr(BitConverter.ToInt32(aByteSmall, 0));
 
-			Icon iConLarge = new Icon(new MemoryStream(GetIcon(pClickOnceIcon, true)));    //Large Icons
-			Icon iConSmall = new Icon(new MemoryStream(GetIcon(pClickOnceIconSmall, false))); //Small Icons
+			Icon iconLarge = new Icon(new MemoryStream(GetIcon(hIconLarge, true)));    //Large Icons
+			Icon iconSmall = new Icon(new MemoryStream(GetIcon(hIconSmall, false))); //Small Icons
 			// The handles can be destroyed here because GetIcon has already copied the pixels into
 			// managed byte arrays.
-			DestroyIcon(pClickOnceIcon);
-			DestroyIcon(pClickOnceIconSmall);
-			this.NetIcon = iConLarge;
-			this.NetIconSmall = iConSmall;
+			DestroyIcon(hIconLarge);
+			DestroyIcon(hIconSmall);
+			this.NetIcon = iconLarge;
+			this.NetIconSmall = iconSmall;
 		}
 
 		public Icon NetIcon
@@ -239,10 +239,10 @@ namespace HIconToIcon
 			// end.
 			int sizePosition = (int)Stream.Position;
 			int iImageSize = System.Runtime.InteropServices.Marshal.SizeOf(typeof(BITMAPINFOHEADER));
-			Writer.Write((Int32)0);
+			Writer.Write(0);
 			// The image offset is sizePosition (14) plus the size and offset fields (8), giving
 			// 22. That is where the bitmap header starts.
-			Writer.Write((Int32)(sizePosition + 8));
+			Writer.Write(sizePosition + 8);
 			Int32[] palette = new Int32[256];
 			IntPtr hPalette = GetStockObject(DEFAULT_PALETTE);
 			uint iPaletteSize = GetPaletteEntries(hPalette, 0, 256, palette);
@@ -297,8 +297,7 @@ namespace HIconToIcon
 			DeleteObject(hMask);
 			DeleteDC(hCompatibleDC);
 			ReleaseDC(IntPtr.Zero, hDC);
-			byte[] icon = Stream.ToArray();
-			return icon;
+			return Stream.ToArray();
 		}
 		public class MyFileInfo
 		{
