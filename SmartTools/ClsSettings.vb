@@ -41,13 +41,12 @@ Public Class ComboLabel
     End Sub
 End Class
 ''' <summary>
-''' Each setting is a string value, "True" or "False", under the Settings key in HKEY_LOCAL_MACHINE
-''' (&amp;H80000002).
+''' Each setting is a string value, "True" or "False", under the Settings key in HKEY_LOCAL_MACHINE.
 ''' </summary>
 Public Class ClsSettings
     Public Sub New()
         ' Creates the key on every construction, so the getters and setters below find it.
-        SmartTools.Registry.RegistryModule.CreateNewKey(&H80000002, "Software\EVRAFEN\SMT\Settings")
+        SmartTools.Registry.RegistryModule.CreateNewKey(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings")
     End Sub
     Private wOfficon As Boolean
     ''' <summary>
@@ -56,7 +55,7 @@ Public Class ClsSettings
     ''' </summary>
     Public Property ShowOffIcon() As Boolean
         Get
-            If SmartTools.Registry.RegistryModule.QueryValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowOFFicon") = "True" Then
+            If SmartTools.Registry.RegistryModule.QueryValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowOFFicon") = "True" Then
                 wOfficon = True
             Else
                 wOfficon = False
@@ -70,13 +69,13 @@ Public Class ClsSettings
             Else
                 setval = "True"
             End If
-            SmartTools.Registry.RegistryModule.SetKeyValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowOFFicon", setval, 1)
+            SmartTools.Registry.RegistryModule.SetKeyValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowOFFicon", setval, SmartTools.Registry.RegistryModule.REG_SZ)
         End Set
     End Property
     Private wReseticon As Boolean
     Public Property ShowResetIcon() As Boolean
         Get
-            If SmartTools.Registry.RegistryModule.QueryValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowReseticon") = "True" Then
+            If SmartTools.Registry.RegistryModule.QueryValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowReseticon") = "True" Then
                 wReseticon = True
             Else
                 wReseticon = False
@@ -90,13 +89,13 @@ Public Class ClsSettings
             Else
                 setval = "True"
             End If
-            SmartTools.Registry.RegistryModule.SetKeyValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowReseticon", setval, 1)
+            SmartTools.Registry.RegistryModule.SetKeyValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowReseticon", setval, SmartTools.Registry.RegistryModule.REG_SZ)
         End Set
     End Property
     Private wStorageicon As Boolean
     Public Property ShowStorageIcon() As Boolean
         Get
-            If SmartTools.Registry.RegistryModule.QueryValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowStorageicon") = "True" Then
+            If SmartTools.Registry.RegistryModule.QueryValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowStorageicon") = "True" Then
                 wStorageicon = True
             Else
                 wStorageicon = False
@@ -110,13 +109,13 @@ Public Class ClsSettings
             Else
                 setval = "True"
             End If
-            SmartTools.Registry.RegistryModule.SetKeyValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowStorageicon", setval, 1)
+            SmartTools.Registry.RegistryModule.SetKeyValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowStorageicon", setval, SmartTools.Registry.RegistryModule.REG_SZ)
         End Set
     End Property
     Private wMemoryicon As Boolean
     Public Property ShowMemoryIcon() As Boolean
         Get
-            If SmartTools.Registry.RegistryModule.QueryValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowMemoryicon") = "True" Then
+            If SmartTools.Registry.RegistryModule.QueryValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowMemoryicon") = "True" Then
                 wMemoryicon = True
             Else
                 wMemoryicon = False
@@ -130,7 +129,7 @@ Public Class ClsSettings
             Else
                 setval = "True"
             End If
-            SmartTools.Registry.RegistryModule.SetKeyValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "ShowMemoryicon", setval, 1)
+            SmartTools.Registry.RegistryModule.SetKeyValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "ShowMemoryicon", setval, SmartTools.Registry.RegistryModule.REG_SZ)
         End Set
     End Property
     Private wFirstLoad As Boolean
@@ -139,7 +138,7 @@ Public Class ClsSettings
     ''' </summary>
     Public Property FirstLoad() As Boolean
         Get
-            If SmartTools.Registry.RegistryModule.QueryValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "FirstLoad") = "True" Then
+            If SmartTools.Registry.RegistryModule.QueryValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "FirstLoad") = "True" Then
                 wFirstLoad = True
             Else
                 wFirstLoad = False
@@ -153,7 +152,7 @@ Public Class ClsSettings
             Else
                 setval = "True"
             End If
-            SmartTools.Registry.RegistryModule.SetKeyValue(&H80000002, "Software\EVRAFEN\SMT\Settings", "FirstLoad", setval, 1)
+            SmartTools.Registry.RegistryModule.SetKeyValue(SmartTools.Registry.RegistryModule.HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SMT\Settings", "FirstLoad", setval, SmartTools.Registry.RegistryModule.REG_SZ)
         End Set
     End Property
 

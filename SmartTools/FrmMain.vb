@@ -67,8 +67,8 @@ Namespace SmartTools
         Friend BatteryInfo As Battery
         Friend StorageInfo As Storage
         Friend MemoryInfo As Memory
-        Friend BatteryBar As vProgressBar2
-        Friend BackupBatteryBar As vProgressBar2
+        Friend BatteryBar As vProgressBar
+        Friend BackupBatteryBar As vProgressBar
         Friend StorageDiagram As RoundDiagram
         Friend StorageCardDiagram As RoundDiagram
         Friend MemoryDiagram As RoundDiagram
@@ -101,10 +101,10 @@ Namespace SmartTools
         Dim icoIdxProc As String = "#113"
         Friend WithEvents trayResetIcon As New MHCF.Utils.NotifyIcon
         Dim icoIdxReset As String = "#114"
-        Private Sub InitializeComponent2()
+        Private Sub InitializeCustomControls()
             AddHandler Me.Closing, AddressOf Close_Cancel
-            BatteryBar = New vProgressBar2(30, 90, 45, 60)
-            BackupBatteryBar = New vProgressBar2(30, 90, 45, 150)
+            BatteryBar = New vProgressBar(30, 90, 45, 60)
+            BackupBatteryBar = New vProgressBar(30, 90, 45, 150)
             StorageDiagram = New RoundDiagram(60, 204, 20)
             StorageDiagram.FillColor = Color.Magenta
             StorageDiagram.GradesColor = Color.Blue
@@ -200,13 +200,13 @@ Namespace SmartTools
         End Sub
 
         ''' <summary>
-        ''' InitializeComponent2 runs after the designer setup; it creates the gauges and buttons
+        ''' InitializeCustomControls runs after the designer setup; it creates the gauges and buttons
         ''' and hooks Close_Cancel to Closing.
         ''' </summary>
         Public Sub New()
             MyBase.New()
             InitializeComponent()
-            InitializeComponent2()
+            InitializeCustomControls()
         End Sub
 #Region "Code gestion device"
 
@@ -375,8 +375,7 @@ Namespace SmartTools
 
         Private Sub UpdateStorageCards()
             Dim Sel As String
-            ' Assigning Nothing to an Integer gives 0, so numbering starts at the first menu item.
-            Dim i As Integer = Nothing
+            Dim i As Integer = 0
             Dim mi As ExtMenuItem
             Dim s, v As String
             Dim g As Graphics
@@ -398,9 +397,7 @@ Namespace SmartTools
                         i = i + 1
                     Next
                 End If
-                ' A non-zero item count converts to True, so this branch runs only when at least
-                ' one card is present.
-                If MnuCards.MenuItems.Count Then
+                If MnuCards.MenuItems.Count > 0 Then
                     'If the selected one is not present, setting it to zero.
                     If SelectedCard > MnuCards.MenuItems.Count - 1 Then
                         SelectedCard = 0
@@ -807,11 +804,7 @@ Namespace SmartTools
         ''' </summary>
         Private Sub runHelp()
             Dim pi As New ProcessInfo
-            Dim CmdLine As String
-            Dim ExeName As String
-            ExeName = "peghelp.exe"
-            CmdLine = "\Windows\smt.htm#Main_Contents"
-            SmartTools.FrmMain.CreateProcess(ExeName, CmdLine, pi)
+            CreateProcess("peghelp.exe", "\Windows\smt.htm#Main_Contents", pi)
         End Sub
 
 
@@ -821,7 +814,6 @@ Namespace SmartTools
         ''' </summary>
         Public Shared Function CreateProcess(ByVal ExeName As String, ByVal CmdLine As _
            String, ByVal pi As ProcessInfo) As Boolean
-            Dim InvalidHndl As Integer = -1
             Dim res As Integer
             Dim flags As Integer = 0   'can specify priority here (realtime, high, etc)
             Dim sa As Byte() = New Byte(128) {}
@@ -835,7 +827,7 @@ Namespace SmartTools
         ''' <summary>
         ''' Without a work permit the form stays loaded but has no tray icons and no timer.
         ''' </summary>
-        Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
             If PermitWork = False Then
                 Exit Sub
             End If
@@ -883,8 +875,7 @@ Namespace SmartTools
             ' which also modify those icons, never run before the icons exist.
             If ObjectLoaded = True Then UpdateDeviceData()
             Legends()
-            Dim nG As Graphics = e.Graphics
-            nG.DrawImage(RC, 0, 0)
+            e.Graphics.DrawImage(RC, 0, 0)
         End Sub
 
         ''' <summary>

@@ -20,11 +20,11 @@ Public Class FrmProcess
 
         'Cet appel est requis par le Concepteur Windows Form.
         InitializeComponent()
-        InitializeComponent2()
+        InitializeCustomControls()
 
     End Sub
 
-    Private Sub InitializeComponent2()
+    Private Sub InitializeCustomControls()
         Me.BtnStop = New AdvancedButton()
         BtnStop.Icon = New Bitmap(asm.GetManifestResourceStream("SmartTools.stop.gif"))
         BtnStop.IconOn = New Bitmap(asm.GetManifestResourceStream("SmartTools.stopon.gif"))
@@ -133,8 +133,7 @@ Public Class FrmProcess
         ' Captions longer than the 256-character buffer come back truncated.
         Dim sb As New StringBuilder(256)
         GetWindowText(hWnd, sb, sb.Capacity)
-        Dim Window As String = sb.ToString
-        GetWindowText = Window
+        GetWindowText = sb.ToString
     End Function
 
     Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
@@ -195,14 +194,13 @@ Public Class FrmProcess
                 Dim hWnd As New IntPtr(CInt(LvProc.FocusedItem.SubItems(1).Text))
                 ' &H10 is WM_CLOSE. The application is only asked to close and may refuse or
                 ' prompt, so its row can remain after the reload.
-                Dim lResult As IntPtr = SendMessage(hWnd, &H10, 0, 0)
+                SendMessage(hWnd, &H10, 0, 0)
 
                 Dim w As Integer = 0
                 Cursor.Current = Cursors.WaitCursor
                 ' Waits about one second with the wait cursor shown, giving the window time to
                 ' close before the list is rebuilt.
-                Dim strt As Date = Now()
-                Dim sleepTill As Date = strt.AddMilliseconds(1000)
+                Dim sleepTill As Date = Now.AddMilliseconds(1000)
                 Do Until sleepTill < Now
                     w = w + 10
                 Loop
@@ -229,18 +227,15 @@ Public Class FrmProcess
     Private Declare Function IsWindowVisible Lib "coredll" (ByVal hWnd As IntPtr) As Boolean
 
     Public Function GetCurrentProcessName(ByVal wHandle As IntPtr) As String
-        Dim sb As StringBuilder
-        Dim count As Integer = 256
-        Dim maxLen As Integer = 256
-        sb = New StringBuilder(count)
+        Dim sb As New StringBuilder(256)
         ' If the call fails the buffer stays empty and an empty name is returned. Neither filter
         ' matches an empty name.
-        GetModuleFileName(wHandle, sb, maxLen)
+        GetModuleFileName(wHandle, sb, sb.Capacity)
         GetCurrentProcessName = sb.ToString
     End Function
 
     Private Sub FrmProcess_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        frproc = Nothing
+        FrProc = Nothing
     End Sub
 
 End Class

@@ -18,8 +18,8 @@ Public Class FrmSettings
     End Sub
 
     Private Sub CheckOffIcon_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckOffIcon.CheckStateChanged
-        ' Only Checked (1) counts as on; an Indeterminate box also sets False.
-        If CheckOffIcon.CheckState = 1 Then
+        ' Only Checked counts as on; an Indeterminate box also sets False.
+        If CheckOffIcon.CheckState = CheckState.Checked Then
             Settings.ShowOffIcon = True
         Else
             Settings.ShowOffIcon = False
@@ -28,7 +28,7 @@ Public Class FrmSettings
 
 
     Private Sub CheckResetIcon_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckResetIcon.CheckStateChanged
-        If CheckResetIcon.CheckState = 1 Then
+        If CheckResetIcon.CheckState = CheckState.Checked Then
             Settings.ShowResetIcon = True
         Else
             Settings.ShowResetIcon = False
@@ -36,7 +36,7 @@ Public Class FrmSettings
     End Sub
 
     Private Sub CheckStorageIcon_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckStorageIcon.CheckStateChanged
-        If CheckStorageIcon.CheckState = 1 Then
+        If CheckStorageIcon.CheckState = CheckState.Checked Then
             Settings.ShowStorageIcon = True
         Else
             Settings.ShowStorageIcon = False
@@ -44,7 +44,7 @@ Public Class FrmSettings
     End Sub
 
     Private Sub CheckMemoryIcon_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckMemoryIcon.CheckStateChanged
-        If CheckMemoryIcon.CheckState = 1 Then
+        If CheckMemoryIcon.CheckState = CheckState.Checked Then
             Settings.ShowMemoryIcon = True
         Else
             Settings.ShowMemoryIcon = False

@@ -44,9 +44,9 @@ Namespace SmartTools
         Private mValue As String
         Private mID As String
 
-        Public Sub New(ByVal strValue As String, ByVal intID As String)
+        Public Sub New(ByVal strValue As String, ByVal strID As String)
             mValue = strValue
-            mID = intID
+            mID = strID
 
         End Sub
         Public Sub New()

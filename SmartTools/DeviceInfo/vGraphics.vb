@@ -1,7 +1,7 @@
 Option Strict On
 
 Namespace SmartTools.DeviceInfo
-Public Class vProgressBar2
+Public Class vProgressBar
     Public Left As Integer
     Public Top As Integer
     Public Width As Integer
@@ -46,10 +46,10 @@ Public Class vProgressBar2
         Dim wGradesNr As Integer
         Dim wGradesRect As Rectangle
         '--------------------------------------------------------------------
-        Dim Bara1 As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
-        Dim Bara2 As Rectangle = New Rectangle(0, 0, Me.Width, _
+        Dim WholeBar As Rectangle = New Rectangle(0, 0, Me.Width, Me.Height)
+        Dim EmptyBar As Rectangle = New Rectangle(0, 0, Me.Width, _
                                    CInt(Me.Height - (Me.Height / Me.TotalNumberOfGrades) * Me.ActualNumberOfGrades))
-        Gr.FillRectangle(New SolidBrush(Me.GradesColor), Bara1)
+        Gr.FillRectangle(New SolidBrush(Me.GradesColor), WholeBar)
 
         '--------------------------------------------------------------------
         wGradesRect = New Rectangle(2, 0, Me.Width - 4, 8)
@@ -58,8 +58,8 @@ Public Class vProgressBar2
             wGradesRect.Y = wGradesRect.Y + 10
         Next
         '--------------------------------------------------------------------
-        Gr.FillRectangle(New SolidBrush(Me.FillColor), Bara2)
-        Gr.DrawRectangle(New Pen(Me.ContourColor), Bara1.X, Bara1.Y, Bara1.Width - 1, Bara1.Height - 1)
+        Gr.FillRectangle(New SolidBrush(Me.FillColor), EmptyBar)
+        Gr.DrawRectangle(New Pen(Me.ContourColor), WholeBar.X, WholeBar.Y, WholeBar.Width - 1, WholeBar.Height - 1)
         Gr.Dispose()
     End Sub
     Public Sub Refresh(ByVal wGraphics As Graphics)

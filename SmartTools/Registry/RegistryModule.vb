@@ -55,7 +55,7 @@ Module RegistryModule
                 lRetVal = RegSetValueExString(hkey, sValueName, 0, lType, lData, Len(lData) * 2)
             Case REG_DWORD
                 lValueLong = CInt(vValue)
-                lRetVal = RegSetValueExInt32(hkey, sValueName, 0, lType, CInt(lValueLong), 4)
+                lRetVal = RegSetValueExInt32(hkey, sValueName, 0, lType, lValueLong, 4)
         End Select
 
         SetValueEx = lRetVal
